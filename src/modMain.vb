@@ -212,12 +212,12 @@ Module modMain
         szMonth = LeadingZeros(LeadingZeroLen, StringLen) & Month(LogDate)
 
         LeadingZeroLen = 2
-        StringLen = Len(CStr(Day(LogDate)))
+        StringLen = Len(CStr(VB.Day(LogDate)))
 
         '-------------------------------------------------------------------------------
         ' Y2K Patch
         '-------------------------------------------------------------------------------
-        szDay = LeadingZeros(LeadingZeroLen, StringLen) & Day(LogDate)
+        szDay = LeadingZeros(LeadingZeroLen, StringLen) & VB.Day(LogDate)
 
         ' The "SF" connector writes its logs under the "POC" prefix. Other connectors use their
         ' own name.
@@ -637,6 +637,62 @@ Module modMain
 
     End Function
 
+    Function WriteMessageTrace(ByVal AcLogTime As Date, ByVal MessageID As String, ByVal TraceOutput As System.Text.StringBuilder) As Integer
+
+        ' Writes what the trace window shows for one day's logs: the Fork/Split line, then a
+        ' Queued line, the outbound delivery lines and the debug lines for each route. Returns
+        ' the number of routes, 0 when the message was not requeued that day.
+
+        Dim sresults As String
+        Dim nReturn As Integer
+        Dim Routes() As MERoute
+        Dim lNumR As Integer
+        Dim i As Integer
+
+        ' Only the day's debug log is searched for the split. Later lookups for its routes
+        ' reuse the same AcLogTime, so they read only that day's files.
+        If GetRouteInformationFromSMTPLogs(AcLogTime, MessageID, Routes) = 1 Then
+
+            ' This counts matched ME-I0018 lines, which can include routes with no requeued
+            ' ID.
+            lNumR = GetNumRoutes(Routes)
+
+            TraceOutput.Append("Fork/Split: Message ID [" & MessageID & "] requeued/split into " & lNumR & " messages for delivery to target domains." & vbNewLine)
+
+            For i = 0 To lNumR - 1
+
+                ' output ME debug log information from the SMTP queue (connector)
+                TraceOutput.Append(Routes(i).EventDate & " Queued: Message ID [" & MessageID & "] queued for delivery to the domain [" & Routes(i).TargetDomain & "] at the SMTP Outbound Queue with a new Message ID of [" & Routes(i).MessageID & "]" & vbNewLine & vbNewLine)
+
+                ' output ME activity log information from the SMTP queue (connector)
+                sresults = ""
+                nReturn = GetSMTPOutboundTransactionSMTPLog(AcLogTime, Routes(i).MessageID, sresults)
+                If nReturn = 1 Then
+
+                    TraceOutput.Append("Status: SMTP Outbound Delivery details for Message ID [" & Routes(i).MessageID & "] to domain [" & Routes(i).TargetDomain & "] follow below: " & vbNewLine)
+
+                    TraceOutput.Append(sresults & vbCrLf)
+
+
+                End If
+
+                ' output debug lines relaying to this message ID
+                sresults = ""
+                nReturn = GetDebugInformationFromSMTPLogs(AcLogTime, Routes(i).MessageID, sresults)
+                If nReturn = 1 Then
+
+                    TraceOutput.Append(vbCrLf & "Debug delivery information for Message ID [" & MessageID & "] " & vbNewLine)
+                    TraceOutput.Append(sresults & vbCrLf)
+
+                End If
+            Next i
+
+        End If
+
+        WriteMessageTrace = lNumR
+
+    End Function
+
     Sub SetTraceOutput(ByVal sString As String)
 
         frmTrace.txtTrace.Text = ""
@@ -671,11 +727,9 @@ Module modMain
 
         Dim WasOutput As Boolean
 
-        Dim nReturn As Integer
-
         Dim Params() As String
 
-        Dim Routes() As MERoute
+        Dim TraceText As System.Text.StringBuilder
         Dim AcLogTime As Date
         Dim Link As String
         Dim MessageID As String
@@ -720,50 +774,13 @@ Module modMain
             ' Get the current date
             AcLogTime = ConvertYYMMDDToDate(VB6.Format(DateAdd(DateInterval.Day, nFirstDateMinus, Now()), "YYMMDD"))
 
-            ' Only the day's debug log is searched for the split. Later lookups for its routes
-            ' reuse the same AcLogTime, so they read only that day's files.
-            nResult = GetRouteInformationFromSMTPLogs(AcLogTime, MessageID, Routes)
+            TraceText = New System.Text.StringBuilder
+            nResult = WriteMessageTrace(AcLogTime, MessageID, TraceText)
 
-            If nResult = 1 Then
+            If nResult > 0 Then
 
-                Dim lNumR As Integer
-                Dim i As Integer
-
-                ' This counts matched ME-I0018 lines, which can include routes with no requeued
-                ' ID.
-                lNumR = GetNumRoutes(Routes)
-
-                WriteTraceOutput("Fork/Split: Message ID [" & MessageID & "] requeued/split into " & lNumR & " messages for delivery to target domains." & vbNewLine)
+                WriteTraceOutput(TraceText.ToString())
                 WasOutput = True
-
-                For i = 0 To lNumR - 1
-
-                    ' output ME debug log information from the SMTP queue (connector)
-                    WriteTraceOutput(Routes(i).EventDate & " Queued: Message ID [" & MessageID & "] queued for delivery to the domain [" & Routes(i).TargetDomain & "] at the SMTP Outbound Queue with a new Message ID of [" & Routes(i).MessageID & "]" & vbNewLine & vbNewLine)
-
-                    ' output ME activity log information from the SMTP queue (connector)
-                    sresults = ""
-                    nReturn = GetSMTPOutboundTransactionSMTPLog(AcLogTime, Routes(i).MessageID, sresults)
-                    If nReturn = 1 Then
-
-                        WriteTraceOutput("Status: SMTP Outbound Delivery details for Message ID [" & Routes(i).MessageID & "] to domain [" & Routes(i).TargetDomain & "] follow below: " & vbNewLine)
-
-                        WriteTraceOutput(sresults & vbCrLf)
-
-
-                    End If
-
-                    ' output debug lines relaying to this message ID
-                    sresults = ""
-                    nReturn = GetDebugInformationFromSMTPLogs(AcLogTime, Routes(i).MessageID, sresults)
-                    If nReturn = 1 Then
-
-                        WriteTraceOutput(vbCrLf & "Debug delivery information for Message ID [" & MessageID & "] " & vbNewLine)
-                        WriteTraceOutput(sresults & vbCrLf)
-
-                    End If
-                Next i
-
 
                 ' break out of the while loop
                 bContinue = False
