@@ -73,8 +73,8 @@ Namespace Global.MailEnable.Administration
             ' messages as they left the outgoing queue (SMTP-OU).
             Dim Results As New List(Of TrackMessageResult)
             Dim Messages As New Dictionary(Of String, TrackMessageResult)
-            Dim SenderFound As New List(Of String)
-            Dim RecipientFound As New List(Of String)
+            Dim SenderFound As New HashSet(Of String)
+            Dim RecipientFound As New HashSet(Of String)
             Dim Fields() As String
             Dim Message As TrackMessageResult = Nothing
             Dim sDirection As String
