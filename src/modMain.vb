@@ -719,8 +719,6 @@ Module modMain
     Sub Main()
 
 
-        Dim sresults As String
-
         Dim nResult As Integer
         Dim nFirstDateMinus As Short
         Dim bContinue As Boolean
@@ -733,8 +731,6 @@ Module modMain
         Dim AcLogTime As Date
         Dim Link As String
         Dim MessageID As String
-
-        sresults = ""
 
         WasOutput = False
 
@@ -768,8 +764,6 @@ Module modMain
 
 
         Do While bContinue
-
-            sresults = ""
 
             ' Get the current date
             AcLogTime = ConvertYYMMDDToDate(VB6.Format(DateAdd(DateInterval.Day, nFirstDateMinus, Now()), "YYMMDD"))
