@@ -230,7 +230,7 @@ Friend Module modConfig
                 lngValue = SubKeyValue
                 lRetVal = RegSetValueExLong(hKey, SubKeyName, 0, lType, lngValue, 4)
             Case Else
-                lRetVal = RegSetValueEx(hKey, SubKeyName, 0, lType, SubKeyValue, Len(StrConv(SubKeyValue, VbStrConv.None)))
+                lRetVal = RegSetValueEx(hKey, SubKeyName, 0, lType, SubKeyValue, Len(StrConv(SubKeyValue, VbStrConv.None)) + 1)
         End Select
         If lRetVal <> ERROR_NONE Then GoTo CreateError
         ' The handle is closed on both the success and the failure path, once the create has run.

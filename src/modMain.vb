@@ -246,6 +246,7 @@ Module modMain
         sFilename = GetLoggingDirectory("SMTP", "Activity") & "\" & GetFilenameFromDate("SMTP", "Activity", StartDate)
 
         ' Open file
+        On Error Resume Next
         f = New FileStream(sFilename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         sr = New StreamReader(f)
 
@@ -254,6 +255,7 @@ Module modMain
             GetSMTPOutboundTransactionSMTPLog = 0
             Exit Function
         End If
+        On Error GoTo 0
 
         Do While sr.EndOfStream = False
 
@@ -783,7 +785,7 @@ Module modMain
 
                 ' Each "Yes" moves one more day back, with no lower limit. "No" ends the loop with
                 ' nothing shown if no day matched.
-                If MsgBox("Could not find the start point in the logs for this message for date " & AcLogTime & ". Do you wish to search the previous days logs?", vbQuestion Or vbCritical Or vbYesNo, "Warning") = vbYes Then
+                If MsgBox("Could not find the start point in the logs for this message for date " & AcLogTime & ". Do you wish to search the previous days logs?", vbQuestion Or vbYesNo, "Warning") = vbYes Then
                     nFirstDateMinus = nFirstDateMinus - 1
                 Else
                     bContinue = False

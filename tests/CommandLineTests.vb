@@ -4,7 +4,7 @@ Public Class CommandLineTests
     <Fact>
     Public Sub TraceShowsTheSplitOfTodaysMessageInTheTraceWindow()
         Dim AcLogTime As Date = ConvertYYMMDDToDate(Microsoft.VisualBasic.Compatibility.VB6.Format(Now(), "YYMMDD"))
-        UseSampleLogs(Today)
+        Dim Root As String = UseSampleLogs(Today)
         Dim TraceText As New System.Text.StringBuilder
 
         Assert.Equal(2, WriteMessageTrace(AcLogTime, SplitMessage, TraceText))
@@ -20,6 +20,13 @@ Public Class CommandLineTests
             Assert.Contains("ME-I0041: [" & Route(1) & "] delivered to remote domain.", Shown)
         Next
         Assert.False(Global.METracker.My.MyProject.Forms.frmTrace.Visible)
+
+        ' Without the day's Activity log the routes are still traced, with no outbound status.
+        IO.File.Delete(IO.Path.Combine(Root, "SMTP", "SMTP-Activity-" & Today.ToString("yyMMdd") & ".log"))
+        TraceText.Clear()
+        Assert.Equal(2, WriteMessageTrace(AcLogTime, SplitMessage, TraceText))
+        Assert.Contains("ME-I0041: [" & SecondRoute & "] delivered to remote domain.", TraceText.ToString())
+        Assert.DoesNotContain("Status: SMTP Outbound Delivery", TraceText.ToString())
     End Sub
 
 End Class
