@@ -22,7 +22,7 @@ Friend Module modConfig
     Private Declare Function RegSetValueExLong Lib "advapi32.dll" Alias "RegSetValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByRef lpValue As Integer, ByVal cbData As Integer) As Integer
     Public Declare Function RegDeleteKey Lib "advapi32.dll" Alias "RegDeleteKeyA" (ByVal hKey As Integer, ByVal lpSubKey As String) As Integer
     Public Declare Function RegDeleteValue Lib "advapi32.dll" Alias "RegDeleteValueA" (ByVal hKey As Integer, ByVal lpValueName As String) As Integer
-    Const KEY_READ = &H20000 Or KEY_QUERY_VALUE Or KEY_ENUMERATE_SUB_KEYS Or KEY_NOTIFY
+    Const KEY_READ = READ_CONTROL Or KEY_QUERY_VALUE Or KEY_ENUMERATE_SUB_KEYS Or KEY_NOTIFY
 
     Const KEY_ALL_ACCESS = KEY_QUERY_VALUE Or KEY_SET_VALUE Or KEY_CREATE_SUB_KEY Or KEY_ENUMERATE_SUB_KEYS Or KEY_NOTIFY Or KEY_CREATE_LINK
     ' GET VALUE RETURN TYPES
@@ -52,13 +52,13 @@ Friend Module modConfig
 
     Const KEY_CREATE_LINK = &H20
 
-    Const KEY_WRITE As Single = (&H20000 Or &H2 Or &H4)
+    Const KEY_WRITE As Single = (READ_CONTROL Or KEY_SET_VALUE Or KEY_CREATE_SUB_KEY)
 
     '****************************************************************************
 
     ' Open Key Security Options
 
-    Const KEY_EXECUTE = (&H20000 Or &H1 Or &H8 Or &H10)
+    Const KEY_EXECUTE = (READ_CONTROL Or KEY_QUERY_VALUE Or KEY_ENUMERATE_SUB_KEYS Or KEY_NOTIFY)
 
     '****************************************************************************
 
