@@ -112,7 +112,7 @@ Friend Module modConfig
         Dim lpMinimumApplicationAddress As Integer
         Dim lpMaximumApplicationAddress As Integer
         Dim dwActiveProcessorMask As Integer
-        Dim dwNumberOrfProcessors As Integer
+        Dim dwNumberOfProcessors As Integer
         Dim dwProcessorType As Integer
         Dim dwAllocationGranularity As Integer
         Dim dwReserved As Integer
@@ -167,9 +167,8 @@ Friend Module modConfig
     End Function
     Public Function GetRegistryLong(ByVal sKeyName As String, ByVal szValueName As String) As Integer
         On Error Resume Next
-        Dim lValue, lResult As Integer
-        Dim lhKey, lBuf, lValueType, lValueTypeLong As Integer
-        Dim sBuf As String
+        Dim lResult As Integer
+        Dim lhKey, lBuf, lValueType As Integer
 
 
         lResult = RegOpenKeyEx(HKEY_LOCAL_MACHINE, sKeyName, 0, KEY_READ, lhKey)
@@ -178,11 +177,7 @@ Friend Module modConfig
 
 
 
-        Dim lReturnValue As Integer, lReturnValueType As Integer
-
-        ' Initialise buffer
-
-        sBuf = New String(Nothing, lBuf)
+        Dim lReturnValue As Integer
 
         ' Return the registry value
 
@@ -203,7 +198,6 @@ Friend Module modConfig
     End Function
 
     Public Function UpdateKey(ByRef KeyRoot As Integer, ByRef KeyName As String, ByRef SubKeyName As String, ByRef SubKeyValue As String, ByVal lType As Integer) As Boolean
-        Dim LKEY_ALL_ACCESS As Integer
         Dim lRetVal As Integer
         Dim hKey As Integer
         Dim tSecurity As SECURITY_ATTRIBUTES
