@@ -114,17 +114,14 @@ Module modMain
 
         ' Gets the date from the activity log file name (SMTP-Activity-030921w+4.log);
         ' OR (SMTP-Activity-021124.log)
-        Dim BeginTime As String
-        Dim EndTime As Date
+        Dim sDate As String
 
         ' "SMTP-Activity-030921w+4.log" yields "030921w+4". Only its first six characters are read
         ' by ConvertYYMMDDToDate, so the suffix is ignored.
-        BeginTime = GetDDMMYYFromActivityFileName(FileName)
+        sDate = GetYYMMDDFromActivityFileName(FileName)
 
         ' Convert to a date
-        EndTime = ConvertYYMMDDToDate(BeginTime)
-
-        GetDateFromFileName = EndTime
+        GetDateFromFileName = ConvertYYMMDDToDate(sDate)
 
     End Function
 
@@ -144,9 +141,9 @@ Module modMain
 
     End Function
 
-    Public Function GetDDMMYYFromActivityFileName(ByRef FileName As String) As String
+    Public Function GetYYMMDDFromActivityFileName(ByRef FileName As String) As String
 
-        Dim BeginTime As String
+        Dim sDate As String
 
         ' Gets the date from the activity log file name (SMTP-Activity-030921w+4.log);
         ' OR (SMTP-Activity-021124.log)
@@ -154,14 +151,14 @@ Module modMain
         If InStr(1, FileName, "Activity") > 0 Then
             ' The date is the third "-" separated field, cut at the first ".". A name with fewer
             ' than three fields gives Nothing.
-            BeginTime = GetListItem(FileName, "-", 3)
-            BeginTime = GetListItem(BeginTime, ".", 1)
+            sDate = GetListItem(FileName, "-", 3)
+            sDate = GetListItem(sDate, ".", 1)
         Else
-            BeginTime = GetListItem(FileName, "-", 3)
-            BeginTime = GetListItem(BeginTime, ".", 1)
+            sDate = GetListItem(FileName, "-", 3)
+            sDate = GetListItem(sDate, ".", 1)
         End If
 
-        GetDDMMYYFromActivityFileName = BeginTime
+        GetYYMMDDFromActivityFileName = sDate
 
 
     End Function

@@ -51,7 +51,7 @@ Namespace Global.MailEnable.Administration
             For Each sFilename In Directory.GetFiles(Replace(GetLoggingDirectory(ConnectorCode, "Activity"), "\", Path.DirectorySeparatorChar), GetLogPrefixFromConnectorCode(ConnectorCode) & "-Activity-*.log")
 
                 ' "SMTP-Activity-030921w+4.log" and "SMTP-Activity-030921.log" are both of 030921.
-                sDate = Left(GetDDMMYYFromActivityFileName(Path.GetFileName(sFilename)), 6)
+                sDate = Left(GetYYMMDDFromActivityFileName(Path.GetFileName(sFilename)), 6)
 
                 If Not DateList.Contains(sDate) Then
                     DateList.Add(sDate)
