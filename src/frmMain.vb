@@ -230,7 +230,6 @@ Public Class frmMain
 
     Private Sub TraceSelectedMessage()
 
-        Dim TraceResult As String
         Dim OriginMessageID As String
         Dim TrackerOutput As New System.Text.StringBuilder
 
@@ -245,8 +244,6 @@ Public Class frmMain
             ' into a message. This stays active for the rest of the method, so later errors are
             ' skipped silently.
             On Error Resume Next
-
-            TraceResult = ""
 
             OriginDate = GetSelectedDate()
             OriginMessageID = CStr(ResultsList.SelectedItems(0).Tag)
