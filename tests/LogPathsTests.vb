@@ -1,4 +1,4 @@
-' Where the jobs read their logs: modMELogPaths.GetLoggingDirectory and modConfig through the
+' Where the program reads its logs: modMELogPaths.GetLoggingDirectory and modConfig through the
 ' registry stand-in of stubs/.
 Public Class LogPathsTests
 

@@ -1,4 +1,4 @@
-' The jobs of the window, through frmMain as Sub Main shows it, on the sample logs of stubs/.
+' What the window does, through frmMain as Sub Main shows it, on the sample logs of stubs/.
 Public Class WindowTests
 
     Private Shared ReadOnly LogDate As New Date(2026, 12, 1)
